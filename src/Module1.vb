@@ -113,7 +113,7 @@ Module Module1
         Try
             Dim asm As System.Reflection.Assembly = System.Reflection.Assembly.GetEntryAssembly()
             Dim types As System.Type() = asm.GetTypes()
-            Dim bf As BindingFlags = BindingFlags.Instance Or BindingFlags.Public
+            Dim bf As BindingFlags = BindingFlags.Static Or BindingFlags.Public
             Dim type As System.Type = System.Reflection.Assembly.GetEntryAssembly().GetType(CallerNamespace & ".ProcessNotification")
             Dim mi As MethodInfo = type.GetMethod("ProcessNotificationEngine", bf)
             Dim obj As Object = Nothing
@@ -148,7 +148,7 @@ Module Module1
                 End If
                 Dim asm As System.Reflection.Assembly = System.Reflection.Assembly.GetEntryAssembly()
                 Dim types As System.Type() = asm.GetTypes()
-                Dim bf As BindingFlags = BindingFlags.Instance Or BindingFlags.Public
+                Dim bf As BindingFlags = BindingFlags.Static Or BindingFlags.Public
                 Dim type As System.Type = System.Reflection.Assembly.GetEntryAssembly().GetType(CallerNamespace & ".Logging")
                 Dim mi As MethodInfo = type.GetMethod("Log2DB", bf)
                 Dim obj As Object = Nothing
@@ -181,7 +181,7 @@ Module Module1
     Public Function Log(ByVal messagestring As String)
         Dim asm As System.Reflection.Assembly = System.Reflection.Assembly.GetEntryAssembly()
         Dim types As System.Type() = asm.GetTypes()
-        Dim bf As BindingFlags = BindingFlags.Instance Or BindingFlags.Public
+        Dim bf As BindingFlags = BindingFlags.Static Or BindingFlags.Public
         Dim type As System.Type = System.Reflection.Assembly.GetEntryAssembly().GetType(CallerNamespace & ".Logging")
         Dim mi As MethodInfo = type.GetMethod("TextFileLogging", bf)
         Dim obj As Object = Nothing
