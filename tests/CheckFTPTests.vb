@@ -133,6 +133,7 @@ Public Class CheckFTPTests
 
         Assert.True(Check.Import(SettingsFile(Password:="other", Seconds:=5, Enabled:=False, Logging:=True)))
         Check.TimerStart()
+        Check.TimerStop()
         Assert.Equal(Stored, Check.Export().OuterXml)
     End Sub
 
