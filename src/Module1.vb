@@ -250,6 +250,22 @@ Module Module1
         End Try
     End Function
 
+    ''' <summary>
+    ''' The FTP password is stored as Base64 text, protected for the account that runs the check.
+    ''' A stored value that does not unprotect, such as one saved as plain text, is used as it is.
+    ''' </summary>
+    Private Function ProtectPassword(ByVal Password As String) As String
+        Return Convert.ToBase64String(Security.Cryptography.ProtectedData.Protect(System.Text.Encoding.UTF8.GetBytes(Password), Nothing, Security.Cryptography.DataProtectionScope.CurrentUser))
+    End Function
+
+    Private Function UnprotectPassword(ByVal Stored As String) As String
+        Try
+            Return System.Text.Encoding.UTF8.GetString(Security.Cryptography.ProtectedData.Unprotect(Convert.FromBase64String(Stored), Nothing, Security.Cryptography.DataProtectionScope.CurrentUser))
+        Catch ex As Exception
+            Return Stored
+        End Try
+    End Function
+
 #End Region
 
 #Region "Import/Export"
@@ -333,25 +349,26 @@ Module Module1
                 GetHostname()
                 ReturnCode = False
             End If
-            ' A missing FTP value keeps its current in-memory value, the initializer or a previous
-            ' read, and it is then saved by WriteValues.
+            ' A missing FTP value gets its default, which WriteValues then saves.
             If Not ReadValue("HKLM\SOFTWARE\HealthMonitor\Check\" & _Name & "\FTPServerNameStr", FTPServerNameStr) Then
                 'Specific code for this check
-                GetHostname()
+                FTPServerNameStr = "ftp.domain.com"
                 ReturnCode = False
             End If
             If Not ReadValue("HKLM\SOFTWARE\HealthMonitor\Check\" & _Name & "\FTPUserNameStr", FTPUserNameStr) Then
                 'Specific code for this check
-                GetHostname()
+                FTPUserNameStr = "user1"
                 ReturnCode = False
             End If
             If Not ReadValue("HKLM\SOFTWARE\HealthMonitor\Check\" & _Name & "\FTPPasswordStr", FTPPasswordStr) Then
                 'Specific code for this check
-                GetHostname()
+                FTPPasswordStr = "password"
                 ReturnCode = False
+            Else
+                FTPPasswordStr = UnprotectPassword(FTPPasswordStr)
             End If
 
-            ' Any missing value was replaced by a default or the current field value. Writing
+            ' Any missing value was replaced by its default. Writing
             ' everything back stores those defaults, so the next read finds them all.
             If Not ReturnCode Then
                 If _VerboseLogging Then
@@ -376,7 +393,7 @@ Module Module1
             WriteStringValue("HKLM\SOFTWARE\HealthMonitor\Check\" & _Name & "\Hostname", Hostname)
             WriteStringValue("HKLM\SOFTWARE\HealthMonitor\Check\" & _Name & "\FTPServerNameStr", FTPServerNameStr)
             WriteStringValue("HKLM\SOFTWARE\HealthMonitor\Check\" & _Name & "\FTPUserNameStr", FTPUserNameStr)
-            WriteStringValue("HKLM\SOFTWARE\HealthMonitor\Check\" & _Name & "\FTPPasswordStr", FTPPasswordStr)
+            WriteStringValue("HKLM\SOFTWARE\HealthMonitor\Check\" & _Name & "\FTPPasswordStr", ProtectPassword(FTPPasswordStr))
 
         Catch ex As Exception
             Log(ex.ToString)
@@ -434,6 +451,18 @@ Module Module1
             Result = 2
             MessageString = "Error performing check"
             Log(ex.ToString)
+            ' The failure is reported and stored as a failed login is.
+            If Not interactive Then
+                Notify(Result, MessageString)
+                If LoggingEnabled Then
+                    Log2DB(Result, MessageString)
+                End If
+            End If
+            LastTime = Now()
+            LastResult = Result
+            WriteStringValue("HKLM\SOFTWARE\HealthMonitor\Check\" & _Name & "\GetLastStatus", Result)
+            WriteStringValue("HKLM\SOFTWARE\HealthMonitor\Check\" & _Name & "\GetLastStatusDetails", MessageString)
+            WriteStringValue("HKLM\SOFTWARE\HealthMonitor\Check\" & _Name & "\GetLastCheckTime", Now().ToString(myDTFI))
         End Try
 
     End Sub

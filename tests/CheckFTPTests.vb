@@ -128,6 +128,8 @@ Public Class CheckFTPTests
         Check.TimerStop()
         Using Saved As RegistryKey = Registry.LocalMachine.OpenSubKey(Key)
             Assert.Equal({"600", "True", "False", "Localhost"}, {"CheckSeconds", "CheckEnabled", "LoggingEnabled", "Hostname"}.Select(Function(Name) Saved.GetValue(Name)))
+            ' The default password is saved protected, not as plain text.
+            Assert.NotEqual("password", Saved.GetValue("FTPPasswordStr"))
         End Using
         Dim Stored As String = Check.Export().OuterXml
 
