@@ -111,14 +111,10 @@ Module Module1
 
     Public Function Notify(ByVal Result As Integer, ByVal MessageString As String)
         Try
-            Dim asm As System.Reflection.Assembly = System.Reflection.Assembly.GetEntryAssembly()
-            Dim types As System.Type() = asm.GetTypes()
             Dim bf As BindingFlags = BindingFlags.Static Or BindingFlags.Public
             Dim type As System.Type = System.Reflection.Assembly.GetEntryAssembly().GetType(CallerNamespace & ".ProcessNotification")
             Dim mi As MethodInfo = type.GetMethod("ProcessNotificationEngine", bf)
-            Dim obj As Object = Nothing
-            Dim args As Object = New Object()
-            args = New Object(6) {}
+            Dim args As Object() = New Object(6) {}
             args(0) = Hostname
             args(1) = _Name
             args(2) = Result
@@ -127,7 +123,7 @@ Module Module1
             args(5) = MessageString
             ' False sends a real notification rather than a simulated one.
             args(6) = False '<- Simulate
-            mi.Invoke(obj, args)
+            mi.Invoke(Nothing, args)
         Catch ex As Exception
             Log(ex.ToString)
         End Try
@@ -146,12 +142,9 @@ Module Module1
                     'Risolto...
                     Result = 3
                 End If
-                Dim asm As System.Reflection.Assembly = System.Reflection.Assembly.GetEntryAssembly()
-                Dim types As System.Type() = asm.GetTypes()
                 Dim bf As BindingFlags = BindingFlags.Static Or BindingFlags.Public
                 Dim type As System.Type = System.Reflection.Assembly.GetEntryAssembly().GetType(CallerNamespace & ".Logging")
                 Dim mi As MethodInfo = type.GetMethod("Log2DB", bf)
-                Dim obj As Object = Nothing
 
                 ' One row with three columns: field name, storage type and value.
                 Dim XTraField(,) As String = New String(0, 2) {}
@@ -159,14 +152,13 @@ Module Module1
                 XTraField(0, 1) = "String255"
                 XTraField(0, 2) = FTPServerNameStr
 
-                Dim args As Object = New Object()
-                args = New Object(4) {}
+                Dim args As Object() = New Object(4) {}
                 args(0) = Hostname
                 args(1) = _Name
                 args(2) = Result
                 args(3) = MessageString
                 args(4) = XTraField
-                mi.Invoke(obj, args)
+                mi.Invoke(Nothing, args)
             End If
         Catch ex As Exception
             Log(ex.ToString)
@@ -179,16 +171,12 @@ Module Module1
     ''' Catch blocks.
     ''' </summary>
     Public Function Log(ByVal messagestring As String)
-        Dim asm As System.Reflection.Assembly = System.Reflection.Assembly.GetEntryAssembly()
-        Dim types As System.Type() = asm.GetTypes()
         Dim bf As BindingFlags = BindingFlags.Static Or BindingFlags.Public
         Dim type As System.Type = System.Reflection.Assembly.GetEntryAssembly().GetType(CallerNamespace & ".Logging")
         Dim mi As MethodInfo = type.GetMethod("TextFileLogging", bf)
-        Dim obj As Object = Nothing
-        Dim args As Object = New Object()
-        args = New Object(0) {}
+        Dim args As Object() = New Object(0) {}
         args(0) = "[" & _Name & "] " & messagestring
-        mi.Invoke(obj, args)
+        mi.Invoke(Nothing, args)
     End Function
 
     Public Sub TimerStart()
