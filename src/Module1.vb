@@ -194,9 +194,9 @@ Module Module1
     End Sub
 
     Public Sub TimerStop()
-        ' -1 is Timeout.Infinite for both due time and period, which stops further callbacks until
+        ' An infinite due time and period stop further callbacks until
         ' TimerStart is called.
-        CheckTimer.Change(-1, -1)
+        CheckTimer.Change(Timeout.Infinite, Timeout.Infinite)
     End Sub
 
     ''' <summary>
