@@ -212,10 +212,10 @@ Module Module1
 
     Public Function ReadValue(ByVal KeyName As String, ByRef KeyValue As String) As Boolean
         ReadValue = False
-        Dim myREGTest As Object
+        Dim myShell As Object
         Try
-            myREGTest = CreateObject("Wscript.Shell")
-            KeyValue = myREGTest.RegRead(KeyName)
+            myShell = CreateObject("Wscript.Shell")
+            KeyValue = myShell.RegRead(KeyName)
             ReadValue = True
         Catch ex As Exception
             Log("Failed to Read registry value: " & KeyName)
@@ -228,10 +228,10 @@ Module Module1
     ''' </summary>
     Public Function WriteStringValue(ByVal KeyName As String, ByVal KeyValue As String) As Boolean
         WriteStringValue = True
-        Dim myREGTest As Object
+        Dim myShell As Object
         Try
-            myREGTest = CreateObject("Wscript.Shell")
-            myREGTest.RegWrite(KeyName, KeyValue, "REG_SZ")
+            myShell = CreateObject("Wscript.Shell")
+            myShell.RegWrite(KeyName, KeyValue, "REG_SZ")
         Catch ex As Exception
             WriteStringValue = False
             Log("Failed to Write registry value: " & KeyName)
